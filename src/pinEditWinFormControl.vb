@@ -1627,6 +1627,17 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
         Return txt
     End Function
 
+    Private Sub EditSetText(ByVal text As String)
+        If m_isLoaded Then
+            Try
+                Browser.Document.GetElementById("__editData").SetAttribute("value", text)
+                ExecuteScript("try {editSetHtml(document.getElementById('__editData').value);} catch(E) {}")
+            Catch ex As Exception
+
+            End Try
+        End If
+    End Sub
+
     Private Sub SetHtmlMode(ByVal sHtmlMode As enHtmlMode)
         On Error Resume Next
 
@@ -1729,7 +1740,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
     End Sub
 
 
-    Private Sub browser_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub browser_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Browser.GotFocus
         Me.Focus()
     End Sub
 

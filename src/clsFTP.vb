@@ -1,0 +1,2 @@
+Public Class clsFTP
+End Class

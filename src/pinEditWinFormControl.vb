@@ -1732,7 +1732,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
 
         End Try
         Try
-
+            AddHandler CType(Me.Document, mshtml.HTMLDocumentEvents2_Event).onkeypress, AddressOf Document_onkeypress
         Catch ex As Exception
         End Try
 

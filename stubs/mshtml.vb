@@ -74,4 +74,12 @@ Namespace mshtml
         Property returnValue As Object
     End Interface
 
+    ' Visual Basic declares no event whose delegate returns a value, so here the handler is a Sub;
+    ' the control's handler cancels the key through the event object all the same.
+    Public Delegate Sub HTMLDocumentEvents2_onkeypressEventHandler(ByVal pEvtObj As IHTMLEventObj)
+
+    Public Interface HTMLDocumentEvents2_Event
+        Event onkeypress As HTMLDocumentEvents2_onkeypressEventHandler
+    End Interface
+
 End Namespace

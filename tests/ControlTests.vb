@@ -229,4 +229,39 @@ Public Class SetupTests
         Editor.ModeToolbar = pinEditWinFormControl.enToolbarConfiguration.Internal
         Assert.Equal("", Editor.ToolbarXMLString)
     End Sub
+
+    <Fact>
+    Public Sub NavigationLeavesOnlyTheEditorsOwnPagesThrough()
+        Dim cancelled = Function(url As String)
+                            Dim e As New WebBrowserNavigatingEventArgs(New Uri(url), "")
+                            GetType(WebBrowser).GetMethod("OnNavigating", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Editor.Browser, {e})
+                            Return e.Cancel
+                        End Function
+        Dim page As New Uri(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "editor", "pinEdit.html"))
+        Assert.Equal({True, False, True}, {cancelled("http://example.com/page.html"), cancelled(page.AbsoluteUri), cancelled("file:///tmp/dropped.png")})
+    End Sub
+
+    <Fact>
+    Public Sub ResizeFillsTheControlAtRunTimeAndShowsTheVersionInTheDesigner()
+        Editor.Size = New Drawing.Size(300, 200)
+        Assert.Equal(New Drawing.Rectangle(0, 0, 300, 200), Editor.Browser.Bounds)
+        Editor.Site = New DesignSite
+        Editor.Size = New Drawing.Size(320, 240)
+        Assert.Equal("pinEdit .Net 7.5", Editor.lblMessage.Text)
+        Assert.Equal(-2000, Editor.Browser.Left)
+        Assert.False(Editor.Enabled)
+    End Sub
+
+    Private Class DesignSite
+        Implements ComponentModel.ISite
+
+        Public ReadOnly Property Component As ComponentModel.IComponent Implements ComponentModel.ISite.Component
+        Public ReadOnly Property Container As ComponentModel.IContainer Implements ComponentModel.ISite.Container
+        Public ReadOnly Property DesignMode As Boolean = True Implements ComponentModel.ISite.DesignMode
+        Public Property Name As String Implements ComponentModel.ISite.Name
+
+        Public Function GetService(ByVal serviceType As Type) As Object Implements IServiceProvider.GetService
+            Return Nothing
+        End Function
+    End Class
 End Class

@@ -4,12 +4,14 @@ Partial Class pinEditWinFormControl
     'UserControl überschreibt den Löschvorgang, um die Komponentenliste zu bereinigen.
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         Try
-            m_objSpell = Nothing
-            Browser.Dispose()
-            BrowserPreview.Dispose()
-            Timer.Dispose()
-            TimerPreviewDelay.Dispose()
-            lblMessage.Dispose()
+            If disposing Then
+                m_objSpell = Nothing
+                Browser.Dispose()
+                BrowserPreview.Dispose()
+                Timer.Dispose()
+                TimerPreviewDelay.Dispose()
+                lblMessage.Dispose()
+            End If
         Catch
         End Try
 

@@ -38,6 +38,7 @@ Partial Public Class pinEditWinFormControl
     Dim m_sInstallPath As String = ""
     Dim m_bLoadDone As Boolean = False
     Dim m_bEditorFound As Boolean = False
+    Dim m_bEditorMissingShown As Boolean = False
     Dim m_enHtmlMode As enHtmlMode = enHtmlMode.All
     Dim m_enReturnMode As enReturnMode = enReturnMode.WP
     Dim m_sFile As String = ""
@@ -90,7 +91,7 @@ Partial Public Class pinEditWinFormControl
     Dim m_enFormatMode As enFormatMode = enFormatMode.Advanced
 
     Dim m_enFontSizeType As enFontSizeType = enFontSizeType.pt
-    Dim m_bDebugMode As Boolean = True
+    Dim m_bDebugMode As Boolean = False
 
     ' Events
     Event CreateTable(ByVal sender As Object, ByVal rows As Integer, ByVal columns As Integer, ByRef Cancel As Boolean)
@@ -185,7 +186,7 @@ Public Property FormatMode() As enFormatMode
             ExecuteScript("try { document.getElementById('__editData').value = editGetWord();} catch(Error) {}")
             Return Browser.Document.GetElementById("__editData").GetAttribute("value")
         Catch ex As Exception
-            Return 0
+            Return ""
         End Try
     End Function
     Public Function EditInsertAt(ByVal html As String, ByVal index As Integer) As Boolean
@@ -321,14 +322,14 @@ Public Property SpellDelay() As Long
                     Reload()
                 End If
             Catch ex As Exception
-
+                m_sErrorMessage = ex.Message
             End Try
         End Set
     End Property
     <Category("Appearance"), [Bindable](False), Description("Defines toolbar by XML string"), DefaultValue("")> _
     Public Property ToolbarXMLString() As String
         Get
-            Return m_sToolbarXML
+            Return m_sToolbarXML.Replace("\" & Chr(34), Chr(34)).Replace("\\", "\")
         End Get
         Set(ByVal Value As String)
             m_sToolbarXML = Value
@@ -941,7 +942,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
         Dim selHtml As String = Me.EditGetSelectedHtml()
         Dim a As mshtml.HTMLImg
         Try
-            selHtml = "<img id='__img' src='" & url & "' border=0>"
+            selHtml = "<img id='__img' src='" & Net.WebUtility.HtmlEncode(url) & "' border=0>"
             Me.Document.selection.clear()
             Me.EditInsertHtml(selHtml)
             a = Me.Document.getElementById("__img")
@@ -1226,7 +1227,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
             If Not m_isDictionarySet Then
                 m_objSpell = New Solberix.Components.Web.pinEdit.Spell.pinEditSpell()
 
-                Dim fi As New FileInfo(Me.DictionaryPath)
+                Dim fi As New DirectoryInfo(Me.DictionaryPath)
                 If Not fi.Exists Then
                     MsgBox("Spell Dictionary Path is not valid: " & Me.DictionaryPath, vbCritical, "pinEdit")
                     Return False
@@ -1357,6 +1358,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
     'Setting up the browser object and pass the parameters
     Public Sub Initialize()
         m_bEditorFound = False
+        m_bEditorMissingShown = False
         InitEditor()
 
     End Sub
@@ -1395,8 +1397,9 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
                         log("Init5: file:///" & a & strParameters)
                         Browser.Navigate("file:///" & a & strParameters)
                         m_bEditorFound = True
-                    Else
+                    ElseIf Not m_bEditorMissingShown Then
                         MsgBox("Could not find pinEdit core file at: " & a)
+                        m_bEditorMissingShown = True
 
                     End If
 
@@ -1414,8 +1417,9 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
                             Browser.Navigate("file:///" & a & "/editor/pinEdit.html" & strParameters)
                             m_bEditorFound = True
                         Else
-                            If Me.DebugMode Then
+                            If Me.DebugMode And Not m_bEditorMissingShown Then
                                 MsgBox("Could not find pinEdit core file at: " & a & "\editor\pinEdit.html")
+                                m_bEditorMissingShown = True
                             End If
                             m_bEditorFound = False
                         End If
@@ -1694,7 +1698,8 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
                                                     "editSetToolbarVisible('LEFT',false)")
             Else
                 Execute(" editSetToolbarVisible('TOP',true);" &
-                                              "editSetToolbarVisible('BOTTOM',true);")
+                                              "editSetToolbarVisible('BOTTOM',true);" &
+                                              "editSetToolbarVisible('LEFT',true)")
             End If
         End If
 
@@ -2294,7 +2299,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
                 e.Url.LocalPath.ToLower.EndsWith(".png") Then
                 e.Cancel = True
 
-                objSaveRange.select()
+                If objSaveRange IsNot Nothing Then objSaveRange.select()
                 Dim d As New DataObject
                 d.SetData(DataFormats.Text, True, e.Url.LocalPath)
                 Dim es As DragEventArgs

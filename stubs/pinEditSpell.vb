@@ -12,10 +12,10 @@ Namespace Solberix.Components.Web.pinEdit.Spell
 
         Public Property LicenseKey As String = ""
 
-        ' A Hunspell .dic file with its .aff beside it.
+        ' A folder that holds a Hunspell .dic file with its .aff beside it.
         Public WriteOnly Property DictionaryPath As String
             Set(ByVal Value As String)
-                m_objWordList = WeCantSpell.Hunspell.WordList.CreateFromFiles(Value)
+                m_objWordList = WeCantSpell.Hunspell.WordList.CreateFromFiles(Directory.GetFiles(Value, "*.dic")(0))
             End Set
         End Property
 

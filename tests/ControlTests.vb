@@ -216,22 +216,27 @@ Public Class SetupTests
     End Sub
 
     <Fact>
-    Public Sub ToolbarXMLPathReadsTheFileEscapedForTheScript()
+    Public Sub ToolbarXMLPathReadsTheFileAndTheStringSurvivesASaveAndLoad()
         Dim path As String = IO.Path.GetTempFileName()
         IO.File.WriteAllText(path, "<toolbar image=""a\b.gif"">" & vbCrLf & "<item/>" & vbLf & "</toolbar>")
         Editor.ModeToolbar = pinEditWinFormControl.enToolbarConfiguration.XML
         Editor.ToolbarXMLPath = path
         IO.File.Delete(path)
-        Assert.Equal("<toolbar image=\""a\\b.gif\""><item/></toolbar>", Editor.ToolbarXMLString)
+        Dim xml As String = "<toolbar image=""a\b.gif""><item/></toolbar>"
+        Assert.Equal(xml, Editor.ToolbarXMLString)
+        Editor.ToolbarXMLString = Editor.ToolbarXMLString
+        Assert.Equal(xml, Editor.ToolbarXMLString)
 
         Editor.ToolbarXMLPath = path
-        Assert.Equal("<toolbar image=\""a\\b.gif\""><item/></toolbar>", Editor.ToolbarXMLString)
+        Assert.Equal(xml, Editor.ToolbarXMLString)
         Editor.ModeToolbar = pinEditWinFormControl.enToolbarConfiguration.Internal
         Assert.Equal("", Editor.ToolbarXMLString)
     End Sub
 
     <Fact>
-    Public Sub NavigationLeavesOnlyTheEditorsOwnPagesThrough()
+    Public Sub NavigationLeavesOnlyTheEditorsOwnPagesThroughAndHandsADroppedImageToTheHost()
+        Dim dropped As New List(Of String)
+        AddHandler Editor.DragDrop, Sub(s, e) dropped.Add(e.Data.GetData(DataFormats.Text))
         Dim cancelled = Function(url As String)
                             Dim e As New WebBrowserNavigatingEventArgs(New Uri(url), "")
                             GetType(WebBrowser).GetMethod("OnNavigating", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Editor.Browser, {e})
@@ -239,6 +244,7 @@ Public Class SetupTests
                         End Function
         Dim page As New Uri(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "editor", "pinEdit.html"))
         Assert.Equal({True, False, True}, {cancelled("http://example.com/page.html"), cancelled(page.AbsoluteUri), cancelled("file:///tmp/dropped.png")})
+        Assert.Equal({New Uri("file:///tmp/dropped.png").LocalPath}, dropped)
     End Sub
 
     <Fact>
@@ -251,6 +257,67 @@ Public Class SetupTests
         Assert.Equal(-2000, Editor.Browser.Left)
         Assert.False(Editor.Enabled)
     End Sub
+
+    <Fact>
+    Public Sub DebugModeIsOffUnlessTheHostSetsIt()
+        ' The designer leaves out a property that holds its declared default.
+        Assert.False(ComponentModel.TypeDescriptor.GetProperties(Editor)("DebugMode").ShouldSerializeValue(Editor))
+    End Sub
+
+    <Fact>
+    Public Sub AMissingEditorPageIsReportedOncePerInitializeNotOnEveryPaint()
+        Editor.EditorDirectory = IO.Path.Combine(IO.Path.GetTempPath(), "pinEditMissing")
+        Using dialogs As New DialogCloser, g As Drawing.Graphics = Editor.CreateGraphics()
+            Editor.Initialize()
+            For i As Integer = 1 To 2
+                GetType(Control).GetMethod("OnPaint", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Editor, {New PaintEventArgs(g, Editor.ClientRectangle)})
+            Next
+            Editor.Initialize()
+            Assert.Equal(2, dialogs.Titles.Count)
+        End Using
+        Editor.Timer.Enabled = False
+    End Sub
+
+    <Fact>
+    Public Sub SpellTakesADictionaryFolderUntilSpellingIsSwitchedOff()
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "pinEditDictionary")
+        IO.Directory.CreateDirectory(folder)
+        IO.File.WriteAllText(IO.Path.Combine(folder, "en.aff"), "SET UTF-8" & vbLf)
+        IO.File.WriteAllText(IO.Path.Combine(folder, "en.dic"), "1" & vbLf & "hello" & vbLf)
+        Using dialogs As New DialogCloser
+            Editor.DictionaryPath = folder
+            Editor.Spell()
+            Editor.DictionaryPath = IO.Path.Combine(folder, "missing")
+            Editor.Spell()
+            Assert.Empty(dialogs.Titles)
+            Editor.ClientInterface("", "SPELLOFF", "", "", "", "", "")
+            Editor.Spell()
+            Assert.Equal({"pinEdit"}, dialogs.Titles)
+        End Using
+        IO.Directory.Delete(folder, True)
+    End Sub
+
+    ' Closes each message box the control shows, keeping its title.
+    Private Class DialogCloser
+        Implements IDisposable
+
+        Public ReadOnly Titles As New List(Of String)
+        Private WithEvents Ticker As New Timer With {.Interval = 50, .Enabled = True}
+
+        Private Sub Ticker_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Ticker.Tick
+            For Each f As Form In Application.OpenForms
+                If f.Modal Then
+                    Titles.Add(f.Text)
+                    f.Close()
+                    Exit For
+                End If
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Ticker.Dispose()
+        End Sub
+    End Class
 
     Private Class DesignSite
         Implements ComponentModel.ISite

@@ -194,7 +194,7 @@ Public Property FormatMode() As enFormatMode
             If m_isLoaded Then
                 Browser.Document.GetElementById("__editData").SetAttribute("value", html)
                 ExecuteScript("try {document.getElementById('__editData').value = editInsertHtmlAt(document.getElementById('__editData').value,'" & index & "');} catch(Error) {}")
-                Return IIf(Browser.Document.GetElementById("__editData").GetAttribute("value") = "true", True, False)
+                Return Browser.Document.GetElementById("__editData").GetAttribute("value") = "true"
             End If
         Catch ex As Exception
             Return False
@@ -244,7 +244,7 @@ Public Property FormatMode() As enFormatMode
         Try
             If m_isLoaded Then
                 ExecuteScript("try {document.getElementById('__editData').value = editGetCursorPosition();} catch(Error) {}")
-                Return CType(Browser.Document.GetElementById("__editData").GetAttribute("value"), Integer)
+                Return Browser.Document.GetElementById("__editData").GetAttribute("value")
             End If
         Catch ex As Exception
             Return -1
@@ -311,9 +311,8 @@ Public Property SpellDelay() As Long
                 m_sToolbarXMLPath = Value
                 Dim objReader As StreamReader
                 objReader = New StreamReader(Value)
-                Dim s As String = objReader.ReadToEnd()
+                m_sToolbarXML = objReader.ReadToEnd()
                 objReader.Close()
-                m_sToolbarXML = s
                 m_sToolbarXML = m_sToolbarXML.Replace(Chr(13), "")
                 m_sToolbarXML = m_sToolbarXML.Replace(Chr(10), "")
                 m_sToolbarXML = m_sToolbarXML.Replace("\", "\\")
@@ -747,7 +746,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
         Get
             Try
                 If m_isLoaded Then
-                    Return CType(CType(CType(Browser.Document.DomDocument, mshtml.HTMLDocument).getElementById("pinEdit"), mshtml.HTMLIFrame), mshtml.DispHTMLIFrame).contentWindow.document
+                    Return CType(CType(Browser.Document.DomDocument, mshtml.HTMLDocument).getElementById("pinEdit"), mshtml.HTMLIFrame).contentWindow.document
                 Else
                     Return Nothing
                 End If
@@ -1365,7 +1364,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
 
     Private Sub InitEditor()
         Dim strParameters As String = ""
-        Dim a, b As String
+        Dim a As String
         log("Init1: " & m_bEditorFound)
 
         Try
@@ -1466,10 +1465,8 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
 
     Private Function BuildParameters() As String
         Dim strParameters As String = ""
-        Dim strStyle As String = ""
 
-        strStyle = Design
-        strParameters = "?lng=" & Language & "&style=" & strStyle
+        strParameters = "?lng=" & Language & "&style=" & Design
 
         strParameters = strParameters & "&af=" & IIf(AutoFocus, "1", "0")
         strParameters = strParameters & "&hm=" & IIf(HtmlMode = enHtmlMode.All, "2", "1")
@@ -1752,7 +1749,6 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
 
     Public Function ClientInterface(ByVal mode As String, ByVal sKey As String, ByVal param1 As String, ByVal param2 As String, ByVal param3 As String, ByVal param4 As String, ByVal param5 As String) As String
         Dim sCmd As String = ""
-        Dim sCommand As String = ""
         Try
             If mode = "T" Then
                 RaiseEvent ToolbarAction(Me, sKey)
@@ -1851,7 +1847,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
                     If Not param2 = "" Then keyCode += &H10000
                     If Not param3 = "" Then keyCode += &H20000
                     If Not param4 = "" Then keyCode += &H40000
-                    Dim e As KeyEventArgs = New KeyEventArgs(CType((keyCode), System.Windows.Forms.Keys))
+                    Dim e As KeyEventArgs = New KeyEventArgs(CType(keyCode, System.Windows.Forms.Keys))
                     Me.OnKeyDown(e)
                     If e.SuppressKeyPress Then
                         Return "1"
@@ -1863,7 +1859,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
                 If Not param2 = "" Then keyCode += &H10000
                 If Not param3 = "" Then keyCode += &H20000
                 If Not param4 = "" Then keyCode += &H40000
-                Dim e As KeyEventArgs = New KeyEventArgs(CType((keyCode), System.Windows.Forms.Keys))
+                Dim e As KeyEventArgs = New KeyEventArgs(CType(keyCode, System.Windows.Forms.Keys))
                 Me.OnKeyUp(e)
                 If e.SuppressKeyPress Then
                     Return "1"
@@ -1893,10 +1889,10 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
                 status.FontSize = args(14)
                 status.Color = args(15)
                 status.BackColor = args(16)
-                status.Row = IIf(args(17) = "1", True, False)
-                status.Column = IIf(args(17) = "1", True, False)
-                status.Cell = IIf(args(17) = "1", True, False)
-                status.TableProperty = IIf(args(18) = "1", True, False)
+                status.Row = args(17) = "1"
+                status.Column = args(17) = "1"
+                status.Cell = args(17) = "1"
+                status.TableProperty = args(18) = "1"
 
                 RaiseEvent ToolbarUpdate(Me, status)
                 Return "1"
@@ -1922,9 +1918,9 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
                 Dim textRange As mshtml.IHTMLTxtRange
 
                 Try
-                    textRange = CType(Me.Document.selection.createRange(), mshtml.IHTMLTxtRange)
+                    textRange = Me.Document.selection.createRange()
                     m_sBookmark = textRange.getBookmark()
-                    objSaveRange = CType(Me.Document.selection.createRange(), mshtml.IHTMLTxtRange) 'get a text range of the current selection
+                    objSaveRange = Me.Document.selection.createRange() 'get a text range of the current selection
 
                 Catch ex As Exception
 
@@ -2096,7 +2092,6 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
 
     End Function
     Private Sub pinEditWinFormControl_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
-        Dim f As Form = Me.FindForm
         If Me.DesignMode Then
             Browser.Left = -2000
             BrowserPreview.Left = -2000
@@ -2314,7 +2309,6 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
 
             Else
                 If e.Url.LocalPath.ToLower.IndexOf("?rnd=") >= 0 Then
-                    Dim ur As String = ""
                     Return
                 End If
 
@@ -2328,8 +2322,6 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
 
                     e.Cancel = True
 
-                Else
-                    Dim f As String = ""
                 End If
             End If
         Catch ex As Exception

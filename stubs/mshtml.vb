@@ -61,9 +61,6 @@ Namespace mshtml
 
     Public Interface HTMLIFrame
         Inherits IHTMLElement
-    End Interface
-
-    Public Interface DispHTMLIFrame
         ReadOnly Property contentWindow As IHTMLWindow2
     End Interface
 

@@ -1844,9 +1844,9 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
                 Else
                     Dim keyCode As Integer
                     keyCode = CType(param1, Integer)
-                    If Not param2 = "" Then keyCode += &H10000
-                    If Not param3 = "" Then keyCode += &H20000
-                    If Not param4 = "" Then keyCode += &H40000
+                    If Not param2 = "" Then keyCode += Keys.Shift
+                    If Not param3 = "" Then keyCode += Keys.Control
+                    If Not param4 = "" Then keyCode += Keys.Alt
                     Dim e As KeyEventArgs = New KeyEventArgs(CType(keyCode, System.Windows.Forms.Keys))
                     Me.OnKeyDown(e)
                     If e.SuppressKeyPress Then
@@ -1856,9 +1856,9 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
             ElseIf sKey = "KEYUP" Then
                 Dim keyCode As Integer
                 keyCode = CType(param1, Integer)
-                If Not param2 = "" Then keyCode += &H10000
-                If Not param3 = "" Then keyCode += &H20000
-                If Not param4 = "" Then keyCode += &H40000
+                If Not param2 = "" Then keyCode += Keys.Shift
+                If Not param3 = "" Then keyCode += Keys.Control
+                If Not param4 = "" Then keyCode += Keys.Alt
                 Dim e As KeyEventArgs = New KeyEventArgs(CType(keyCode, System.Windows.Forms.Keys))
                 Me.OnKeyUp(e)
                 If e.SuppressKeyPress Then

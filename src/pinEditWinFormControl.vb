@@ -27,7 +27,7 @@ Partial Public Class pinEditWinFormControl
 
     ' Private Properties
     Dim m_sText As String = ""
-    Dim m_sStyle As enStyle = enStyle.Style5
+    Dim m_enStyle As enStyle = enStyle.Style5
     Dim m_sLanguage As String = DEFAULT_LANGUAGE
     Dim m_isLoaded As Boolean = False
     Dim m_sLastEvent As String = ""
@@ -72,7 +72,7 @@ Partial Public Class pinEditWinFormControl
     Dim m_sToolbarScriptId As String = ""
     Dim m_bEditorOnly As Boolean = False
     Dim m_bHttpsSupport As Boolean = False
-    Dim m_sSupportPostback As Boolean = False
+    Dim m_bSupportPostback As Boolean = False
     Dim m_sCallback As String = ""
     Dim m_enUserMode As enUserMode = enUserMode.WordProcessor
     Dim m_sDocumentBackgroundColor As String = ""
@@ -718,10 +718,10 @@ Public Property TextMode() As enTextMode
     <Category("Appearance"), [Bindable](False), Description("Sets the toolbar style."), DefaultValue(enStyle.Style5)> _
 Public Property Design() As enStyle
         Get
-            Return m_sStyle
+            Return m_enStyle
         End Get
         Set(ByVal Value As enStyle)
-            m_sStyle = Value
+            m_enStyle = Value
             Reload()
 
         End Set
@@ -859,7 +859,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
     End Function
 
     Public Function EditGetActiveObject() As Object
-        Dim m_doc As mshtml.HTMLDocument = Me.Document
+        Dim doc As mshtml.HTMLDocument = Me.Document
         Dim objActiveElement As mshtml.IHTMLElement = Nothing
         Dim objRange As mshtml.IHTMLTxtRange
         Dim objControlRange As mshtml.IHTMLControlRange
@@ -867,17 +867,17 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
         Try
 
             Dim docSelectionType As String
-            If Not m_doc.selection.type = "None" Then
-                docSelectionType = m_doc.selection.type
+            If Not doc.selection.type = "None" Then
+                docSelectionType = doc.selection.type
                 ' Test to see whether what is selected is a control.
                 If docSelectionType = "Control" Then
 
-                    objControlRange = m_doc.selection.createRange
+                    objControlRange = doc.selection.createRange
                     If objControlRange Is Nothing Then Exit Try
                     objActiveElement = objControlRange.item(0)
                 Else
                     ' Test to see whether what is selected is a text element.
-                    objRange = m_doc.selection.createRange
+                    objRange = doc.selection.createRange
                     If Not objRange Is Nothing Then
                         ' Return the IHTMLElement object represented by
                         ' the parentElement method.
@@ -887,7 +887,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
             Else
 
                 Dim objRangeNoSel As mshtml.IHTMLTxtRange
-                objRangeNoSel = m_doc.selection.createRange
+                objRangeNoSel = doc.selection.createRange
                 If Not objRangeNoSel Is Nothing Then
                     objActiveElement = objRangeNoSel.parentElement()
                 End If
@@ -939,15 +939,15 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
 
     Public Function EditAddImage(ByVal url As String) As Object
         Dim selHtml As String = Me.EditGetSelectedHtml()
-        Dim a As mshtml.HTMLImg
+        Dim img As mshtml.HTMLImg
         Try
             selHtml = "<img id='__img' src='" & Net.WebUtility.HtmlEncode(url) & "' border=0>"
             Me.Document.selection.clear()
             Me.EditInsertHtml(selHtml)
-            a = Me.Document.getElementById("__img")
-            a.removeAttribute("id", 1)
-            RaiseEvent AfterImageAdd(Me, a)
-            Return a
+            img = Me.Document.getElementById("__img")
+            img.removeAttribute("id", 1)
+            RaiseEvent AfterImageAdd(Me, img)
+            Return img
         Catch ex As Exception
             Return Nothing
         End Try
@@ -1226,8 +1226,8 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
             If Not m_isDictionarySet Then
                 m_objSpell = New Solberix.Components.Web.pinEdit.Spell.pinEditSpell()
 
-                Dim fi As New DirectoryInfo(Me.DictionaryPath)
-                If Not fi.Exists Then
+                Dim di As New DirectoryInfo(Me.DictionaryPath)
+                If Not di.Exists Then
                     MsgBox("Spell Dictionary Path is not valid: " & Me.DictionaryPath, vbCritical, "pinEdit")
                     Return False
                 Else
@@ -1364,7 +1364,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
 
     Private Sub InitEditor()
         Dim strParameters As String = ""
-        Dim a As String
+        Dim strPath As String
         log("Init1: " & m_bEditorFound)
 
         Try
@@ -1386,38 +1386,38 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
                 If m_sInstallPath <> "" Then
 
                     log("Init4: " & m_sInstallPath & "editor\pinEdit.html")
-                    a = m_sInstallPath & "editor\pinEdit.html"
-                    Dim fi As New FileInfo(a)
+                    strPath = m_sInstallPath & "editor\pinEdit.html"
+                    Dim fi As New FileInfo(strPath)
 
                     If fi.Exists Then
-                        a = a.Replace("\", "/")
-                        a = a.Replace(" ", "%20")
+                        strPath = strPath.Replace("\", "/")
+                        strPath = strPath.Replace(" ", "%20")
                         strParameters = strParameters.Replace(" ", "%20")
-                        log("Init5: file:///" & a & strParameters)
-                        Browser.Navigate("file:///" & a & strParameters)
+                        log("Init5: file:///" & strPath & strParameters)
+                        Browser.Navigate("file:///" & strPath & strParameters)
                         m_bEditorFound = True
                     ElseIf Not m_bEditorMissingShown Then
-                        MsgBox("Could not find pinEdit core file at: " & a)
+                        MsgBox("Could not find pinEdit core file at: " & strPath)
                         m_bEditorMissingShown = True
 
                     End If
 
                 ElseIf m_sInstallPath = "" Then
                     Try
-                        a = [Assembly].GetEntryAssembly.Location
-                        a = a.Substring(0, a.LastIndexOf("\"))
-                        Dim fi As New FileInfo(a & "\editor\pinEdit.html")
+                        strPath = [Assembly].GetEntryAssembly.Location
+                        strPath = strPath.Substring(0, strPath.LastIndexOf("\"))
+                        Dim fi As New FileInfo(strPath & "\editor\pinEdit.html")
                         If fi.Exists Then
 
-                            a = a.Replace("\", "/")
-                            a = a.Replace(" ", "%20")
+                            strPath = strPath.Replace("\", "/")
+                            strPath = strPath.Replace(" ", "%20")
                             strParameters = strParameters.Replace(" ", "%20")
-                            log("Init6: file:///" & a & "/editor/pinEdit.html" & strParameters)
-                            Browser.Navigate("file:///" & a & "/editor/pinEdit.html" & strParameters)
+                            log("Init6: file:///" & strPath & "/editor/pinEdit.html" & strParameters)
+                            Browser.Navigate("file:///" & strPath & "/editor/pinEdit.html" & strParameters)
                             m_bEditorFound = True
                         Else
                             If Me.DebugMode And Not m_bEditorMissingShown Then
-                                MsgBox("Could not find pinEdit core file at: " & a & "\editor\pinEdit.html")
+                                MsgBox("Could not find pinEdit core file at: " & strPath & "\editor\pinEdit.html")
                                 m_bEditorMissingShown = True
                             End If
                             m_bEditorFound = False
@@ -1435,7 +1435,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
     Private Sub Reload()
         If m_isLoaded Then
             m_sText = Text
-            Dim a As String
+            Dim strPath As String
             Dim strParameters = BuildParameters()
 
             If m_sInstallPath <> "" Then
@@ -1443,14 +1443,14 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
                 m_bEditorFound = True
             ElseIf m_sInstallPath = "" Then
                 Try
-                    a = [Assembly].GetEntryAssembly.Location
-                    a = a.Substring(0, a.LastIndexOf("\"))
-                    Dim fi As New FileInfo(a & "\editor\pinEdit.html")
+                    strPath = [Assembly].GetEntryAssembly.Location
+                    strPath = strPath.Substring(0, strPath.LastIndexOf("\"))
+                    Dim fi As New FileInfo(strPath & "\editor\pinEdit.html")
                     If fi.Exists Then
 
 
-                        a = a.Replace("\", "/")
-                        Browser.Navigate("file:///" & a & "/editor/pinEdit.html" & strParameters)
+                        strPath = strPath.Replace("\", "/")
+                        Browser.Navigate("file:///" & strPath & "/editor/pinEdit.html" & strParameters)
                         m_bEditorFound = True
 
 
@@ -1552,16 +1552,16 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
             strParameters = strParameters & "&tbx=1"
         End If
 
-        Dim si As String
+        Dim strColor As String
         If Me.BackColor.Equals(System.Drawing.Color.Empty) = False Then
             If Me.BackColor.Name.ToLower <> "control" Then
                 If Me.BackColor.IsKnownColor Then
                     strParameters = strParameters & "&tbc=" & Me.BackColor.Name
 
                 Else
-                    si = Strings.Right(Me.BackColor.Name, 6)
-                    If si.ToLower <> "ffffff" Then
-                        strParameters = strParameters & "&tbc=" & si
+                    strColor = Strings.Right(Me.BackColor.Name, 6)
+                    If strColor.ToLower <> "ffffff" Then
+                        strParameters = strParameters & "&tbc=" & strColor
 
                     End If
                 End If
@@ -1580,7 +1580,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
 
     End Function
 
-    Private Sub pinEditControl_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub pinEditWinFormControl_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Me.BackColor = System.Drawing.Color.Empty
             Browser.Left = 0

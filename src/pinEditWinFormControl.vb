@@ -1185,8 +1185,6 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
     Public Overloads Function Execute(ByVal FunctionName As String) As Boolean
         If m_isLoaded Then
             Return ExecuteScript(FunctionName)
-        Else
-
         End If
     End Function
 
@@ -1945,24 +1943,21 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
                 Dim e As DragEventArgs
                 e = New DragEventArgs(d, 0, 0, 0, DragDropEffects.All, DragDropEffects.Copy)
                 Me.OnDragDrop(e)
-                If Not e.Effect = DragDropEffects.None Then
-                Else
+                If e.Effect = DragDropEffects.None Then
                     Return "1"
                 End If
 
             ElseIf sKey = "CREATETABLE" Then
                 Dim canceled As Boolean = False
                 RaiseEvent CreateTable(Me, param1, param2, canceled)
-                If Not canceled Then
-                Else
+                If canceled Then
                     Return "1"
                 End If
 
             ElseIf sKey = "OPTIMIZE" Then
                 Dim canceled As Boolean = False
                 RaiseEvent RequireOptimization(Me, canceled)
-                If Not canceled Then
-                Else
+                If canceled Then
                     Return "1"
                 End If
             ElseIf sKey = "TOOLBAR_READY" Then
@@ -2303,7 +2298,6 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
 
                 If Not es.Effect = DragDropEffects.None Then
                     Me.EditAddImage(e.Url.LocalPath)
-                Else
                 End If
 
 

@@ -771,7 +771,7 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
         Dim textRange As mshtml.IHTMLTxtRange
         Dim doc As mshtml.HTMLDocument
 
-        Dim strXPlacementHold As String = ""
+        Dim strRangeHtml As String = ""
 
         doc = Me.Document
         htmlbody = doc.body
@@ -782,8 +782,8 @@ Public ReadOnly Property Document() As mshtml.HTMLDocument
             If doc.selection.type.ToLower() <> "none" Then
                 doc.selection.clear()
             End If
-            strXPlacementHold = textRange.htmlText
-            textRange.text = replaceText & strXPlacementHold
+            strRangeHtml = textRange.htmlText
+            textRange.text = replaceText & strRangeHtml
 
         Loop
 
